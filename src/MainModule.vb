@@ -27,10 +27,10 @@ Module MainModule
                         If Not System.IO.Directory.Exists(userDir & "\Old") Then
                             System.IO.Directory.CreateDirectory(userDir & "\Old")
                         End If
-                        If System.IO.File.Exists(userDir & "\ComportSettings.xml") Then
+                        If System.IO.File.Exists(userDir & "\comportsettings.xml") Then
                             ' Overwrites any earlier backup, so Old holds the file as it was just
                             ' before this conversion.
-                            System.IO.File.Copy(userDir & "\ComportSettings.xml", userDir & "\Old\ComportSettings.xml", True)
+                            System.IO.File.Copy(userDir & "\comportsettings.xml", userDir & "\Old\comportsettings.xml", True)
                         End If
                         ConvertComportSettings(userDir)
                     End If
