@@ -7,8 +7,9 @@ Module MainModule
         Dim envString As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
         ' Splitting the local app data path on the current user name gives the users root and the
         ' per-user suffix. For example, C:\Users\<name>\AppData\Local gives "C:\Users\" and
-        ' "\AppData\Local".
-        Dim strSplit() As String = Regex.Split(envString, Environment.UserName)
+        ' "\AppData\Local". The profile folder may differ from the name in case or carry a suffix
+        ' such as ".DOMAIN", so the split takes the whole folder.
+        Dim strSplit() As String = Regex.Split(envString, "(?<=[\\/])" & Regex.Escape(Environment.UserName) & "(?:\.[^\\/]*)?(?=[\\/])", RegexOptions.IgnoreCase)
         Dim userDirRoot As String = strSplit(0)
         Dim userDirPost As String = strSplit(1)
         Dim usersDir As New System.IO.DirectoryInfo(userDirRoot)

@@ -1,7 +1,8 @@
 ''' <summary>
-''' Runs the built MigrateComport.exe under mono on a made-up Users tree, as a user would: alice is
-''' the current user and has no application folder, station is the station profile, bob has a settings
-''' file and a stale backup, and dave has the folder but no settings file.
+''' Runs the built MigrateComport.exe under mono on a made-up Users tree, as a user would: Alice is
+''' the current user, whose profile folder alice.CONTOSO has no application folder, station is the
+''' station profile, bob has a settings file and a stale backup, and dave has the folder but no
+''' settings file.
 ''' </summary>
 Public Class MigrationTests
     Implements IDisposable
@@ -11,7 +12,7 @@ Public Class MigrationTests
     Private Const StationOld As String = "<comportName>COM7</comportName><comportNumber>7</comportNumber><RTSasPTT>False</RTSasPTT>"
 
     Public Sub New()
-        Directory.CreateDirectory(Path.Combine(users, "alice", "AppData", "Local"))
+        Directory.CreateDirectory(Path.Combine(users, "alice.CONTOSO", "AppData", "Local"))
         Const flags As String = "<DTRasPTT>False</DTRasPTT><TXDasPTT>False</TXDasPTT><FSKforRTTY>False</FSKforRTTY>"
         WriteSettings(AppFolder("station"), "<comportName>COM1</comportName><comportNumber>1</comportNumber><RTSasPTT>True</RTSasPTT>" & flags)
         WriteSettings(AppFolder("station", "Old"), StationOld)
@@ -20,8 +21,8 @@ Public Class MigrationTests
         Directory.CreateDirectory(AppFolder("dave"))
         Dim exe As String = GetType(ComPortSettingsXML).Assembly.Location
         Dim start As New ProcessStartInfo("mono", """" & exe & """ station") With {.UseShellExecute = False}
-        start.EnvironmentVariables("USER") = "alice"
-        start.EnvironmentVariables("XDG_DATA_HOME") = Path.Combine(users, "alice", "AppData", "Local")
+        start.EnvironmentVariables("USER") = "Alice"
+        start.EnvironmentVariables("XDG_DATA_HOME") = Path.Combine(users, "alice.CONTOSO", "AppData", "Local")
         start.EnvironmentVariables("MONO_IOMAP") = "all"
         Using run As Process = Process.Start(start)
             run.WaitForExit()
@@ -61,7 +62,7 @@ Public Class MigrationTests
         Assert.True(settings.RTSasPTT)
         Assert.Contains("<xs:schema", File.ReadAllText(Path.Combine(AppFolder("bob"), "comportsettings.xml")))
         Assert.Contains("<comportName>COM2</comportName>", File.ReadAllText(Path.Combine(AppFolder("bob", "Old"), "comportsettings.xml")))
-        Assert.False(Directory.Exists(AppFolder("alice")))
+        Assert.False(Directory.Exists(AppFolder("alice.CONTOSO")))
         Assert.False(File.Exists(Path.Combine(AppFolder("dave"), "comportsettings.xml")))
     End Sub
 End Class
