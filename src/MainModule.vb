@@ -48,16 +48,16 @@ Module MainModule
     ''' Old copy is left as it was read.
     ''' </summary>
     Private Sub ConvertComportSettings(ByVal userDir As String)
-        Dim m_newComportSettingsXML As New ComPortSettingsXML(userDir)
-        Dim m_oldComportSettingsXML As New ComPortSettingsXML(userDir & "\Old")
+        Dim newComportSettingsXML As New ComPortSettingsXML(userDir)
+        Dim oldComportSettingsXML As New ComPortSettingsXML(userDir & "\Old")
 
-        m_newComportSettingsXML.ComPortName = m_oldComportSettingsXML.ComPortName
-        m_newComportSettingsXML.ComPortNumber = m_oldComportSettingsXML.ComPortNumber
-        m_newComportSettingsXML.DTRasPTT = m_oldComportSettingsXML.DTRasPTT
-        m_newComportSettingsXML.RTSasPTT = m_oldComportSettingsXML.RTSasPTT
-        m_newComportSettingsXML.TXDasPTT = m_oldComportSettingsXML.TXDasPTT
-        m_newComportSettingsXML.FSKforRTTY = m_oldComportSettingsXML.FSKforRTTY
-        m_newComportSettingsXML.Save()
+        newComportSettingsXML.ComPortName = oldComportSettingsXML.ComPortName
+        newComportSettingsXML.ComPortNumber = oldComportSettingsXML.ComPortNumber
+        newComportSettingsXML.DTRasPTT = oldComportSettingsXML.DTRasPTT
+        newComportSettingsXML.RTSasPTT = oldComportSettingsXML.RTSasPTT
+        newComportSettingsXML.TXDasPTT = oldComportSettingsXML.TXDasPTT
+        newComportSettingsXML.FSKforRTTY = oldComportSettingsXML.FSKforRTTY
+        newComportSettingsXML.Save()
 
     End Sub
 
